@@ -215,12 +215,12 @@ namespace Dbasic
 				this.tdRunning = System.Threading.Thread.CurrentThread;
 				this.b4pdir = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().GetName().CodeBase);
 				b4p.cPPC = "true";
-				// CodeBase comes back as a "file:\" URI on the device, and the 6-character prefix
-				// is removed to get a plain folder path. Outside Windows CE, cPPC is set to
-				// "false".
-				if (this.b4pdir.StartsWith(@"file:\")) 
+				// CodeBase comes back as a "file:\" URI on the device and as "file:/" under Mono, and
+				// the "file:\" or "file:" prefix is removed to get a plain folder path. Outside
+				// Windows CE, cPPC is set to "false".
+				if (this.b4pdir.StartsWith("file:")) 
 				{
-					this.b4pdir = this.b4pdir.Remove(0, 6);
+					this.b4pdir = this.b4pdir.Remove(0, this.b4pdir.StartsWith(@"file:\") ? 6 : 5);
 					if (System.Environment.OSVersion.Platform != System.PlatformID.WinCE) b4p.cPPC = "false";
 				}
 				this.var__main_args = args;
