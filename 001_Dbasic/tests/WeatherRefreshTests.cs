@@ -85,6 +85,19 @@ namespace Dbasic.Tests
 		}
 
 		[Fact]
+		public void PagesFollowTheBandsAndDateRulesOfSave()
+		{
+			// Hour 10 is day; cloud cover has other bands for the icon than for the text; a day below 10 loses its
+			// leading zero, and a month of one digit is read too; drops choose the second icon's band.
+			Assert.Empty(RunProgram("rules"));
+			AssertPages(
+				Skin + "1n.png|" + Skin + "d2.png|+12 °C|Ночь|Воскресенье|7 марта|Дождь|Ясно|В|2 м/с",
+				Skin + "3d.png|" + Skin + "d3.png|-1 °C|День|Пятница|1 января|Дождь|Облачно с прояснениями|В|2 м/с",
+				Skin + "3d.png|" + Skin + "ds2.png|+0 °C|День|Понедельник|8 марта|Дождь со снегом|Значительная облачность|В|2 м/с",
+				Skin + "2n.png|" + Skin + "s1.png|+3 °C|Ночь|Суббота|2 января|Снег|Небольшая облачность|В|2 м/с");
+		}
+
+		[Fact]
 		public void APointWithoutForecastShowsTheErrorAndLeavesUpdatedAtZero()
 		{
 			Assert.Equal(new[] { "Basic4ppc: An error occurred on sub __main_save.\r\n\r\nInput string was not in a correct format.\r\nContinue?" }, RunProgram("no-forecasts"));
