@@ -15,7 +15,6 @@ namespace HTTP
 		/// <summary> in milliseconds </summary>
 		public int TimeOut
 		{
-			get { return request.Timeout; }
 			set { request.Timeout = value; }
 		}
 
