@@ -50,11 +50,10 @@ namespace Dbasic.Library
 		{
 		}
 
-		/// <summary> the part of text from start, count characters long, cut to the text </summary>
+		/// <summary> the part of text from start, count characters long, cut at the text's end; a start before the text throws </summary>
 		public string SubString(string text, int start, int count)
 		{
 			int end = Math.Min(text.Length, start + count);
-			start = Math.Max(0, start);
 			return end > start ? text.Substring(start, end - start) : "";
 		}
 

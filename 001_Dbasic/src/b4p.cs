@@ -285,9 +285,9 @@ namespace Dbasic
 				localVars4 = (this.var__main_temp.IndexOf("<point_date_time>", (int)(localVars3 == "" ? 0 : double.Parse(localVars3, b4p.cul)))).ToString(b4p.cul);
 				localVars2 = (this.var__main_temp.IndexOf("</point_date_time>", (int)(localVars4 == "" ? 0 : double.Parse(localVars4, b4p.cul)))).ToString(b4p.cul);
 				((string[,])this.var__main_weather)[(int)0, (int)1] = this.Other.SubString(this.var__main_temp, (int)((localVars4 == "" ? 0 : double.Parse(localVars4, b4p.cul)) + 17), (int)((localVars2 == "" ? 0 : double.Parse(localVars2, b4p.cul)) - (localVars4 == "" ? 0 : double.Parse(localVars4, b4p.cul)) - 17));
-				// This drops everything before the first "<time_step>", so the per-period loop
+				// This drops everything before the first "<timestep>", so the per-period loop
 				// below can search from index 0.
-				this.var__main_temp = this.Other.SubString(this.var__main_temp, (int)(double)(this.var__main_temp.IndexOf("<time_step>", (int)0)), (int)((double)this.var__main_temp.Length - (double)this.var__main_temp.IndexOf("<time_step>", (int)0) + 1));
+				this.var__main_temp = this.Other.SubString(this.var__main_temp, (int)(double)(this.var__main_temp.IndexOf("<timestep>", (int)0)), (int)((double)this.var__main_temp.Length - (double)this.var__main_temp.IndexOf("<timestep>", (int)0) + 1));
 				// Loop counter for rows 0..3 of var__main_weather, one row per forecast period. It
 				// is kept as a culture-invariant string, the way the runtime stores locals.
 				localVars0 = "0";

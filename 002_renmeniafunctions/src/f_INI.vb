@@ -132,78 +132,81 @@ Public Class f_INI
         If fi.Exists Then
             ' Open file for reading
             sr = New StreamReader(mFileName)
-            ' Create DataRow object
-            Dim Row As DataRow
-            ' Read first line
-            Dim Buffer As String = sr.ReadLine()
-            Dim InRow As Boolean = False
+            Try
+                ' Create DataRow object
+                Dim Row As DataRow
+                ' Read first line
+                Dim Buffer As String = sr.ReadLine()
+                Dim InRow As Boolean = False
 
-            ' Create section table -- all sections will be contained in one DataSet object
-            Dim DT As DataTable
-            ' InSection is True only for a section header already seen earlier in the file. Key
-            ' lines under such a repeated header are skipped.
-            Dim InSection As Boolean = False
+                ' Create section table -- all sections will be contained in one DataSet object
+                Dim DT As DataTable
+                ' InSection is True before the first section header and for a section header already
+                ' seen earlier in the file. Key lines there are skipped.
+                Dim InSection As Boolean = True
 
-            ' Read through the file
-            While Buffer IsNot Nothing
-                ' Trim any leading or trailing whitespace from buffer
-                Buffer = Buffer.Trim()
-                ' Blank lines and lines starting with ";" are ignored and are not kept on save.
-                If Buffer <> "" And Not Buffer.StartsWith(";") Then
-                    If Buffer.StartsWith("[") And Buffer.EndsWith("]") Then
-                        ' New section name -- create new table with section name
-                        If InRow Then
-                            DT.Rows.Add(Row)
-                        End If
-                        ' This strips every leading "[" and trailing "]", so "[[a]]" gives "a".
-                        Section = Buffer.TrimStart("["c).TrimEnd("]"c)
-                        InSection = True
-                        ' Retrieve data table if already existing
-                        DT = mData.Tables(Section)
-                        If DT Is Nothing Then
-                            ' Otherwise create new table with section name
-                            DT = New DataTable(Section)
-                            mData.Tables.Add(DT)
-                            ' A row is created only with a new table. InRow marks that it holds
-                            ' keys and must still be added.
-                            Row = DT.NewRow()
-                            InSection = False
-                        End If
-                        InRow = False
-                    Else
-                        ' Add key and value to current table
-                        If Not InSection Then
-                            ' With more than one "=", the line yields more than two parts and the
-                            ' value is stored as "". A line with no "=" also stores "".
-                            Dim Values() As String = Buffer.Split("="c)
-                            ' Do we already have a column with this key
-                            If DT.Columns(Values(0)) Is Nothing Then ' No, add this column
-                                DT.Columns.Add(Values(0))
+                ' Read through the file
+                While Buffer IsNot Nothing
+                    ' Trim any leading or trailing whitespace from buffer
+                    Buffer = Buffer.Trim()
+                    ' Blank lines and lines starting with ";" are ignored and are not kept on save.
+                    If Buffer <> "" And Not Buffer.StartsWith(";") Then
+                        If Buffer.StartsWith("[") And Buffer.EndsWith("]") Then
+                            ' New section name -- create new table with section name
+                            If InRow Then
+                                DT.Rows.Add(Row)
+                            End If
+                            ' This strips every leading "[" and trailing "]", so "[[a]]" gives "a".
+                            Section = Buffer.TrimStart("["c).TrimEnd("]"c)
+                            InSection = True
+                            ' Retrieve data table if already existing
+                            DT = mData.Tables(Section)
+                            If DT Is Nothing Then
+                                ' Otherwise create new table with section name
+                                DT = New DataTable(Section)
+                                mData.Tables.Add(DT)
+                                ' A row is created only with a new table. InRow marks that it must
+                                ' still be added, even with no keys, so that a write finds it.
+                                Row = DT.NewRow()
+                                InSection = False
+                            End If
+                            InRow = Not InSection
+                        Else
+                            ' Add key and value to current table
+                            If Not InSection Then
+                                ' Only the first "=" splits the line, so a value may hold "=". The
+                                ' spaces around it are dropped. A line with no "=" stores "".
+                                Dim Values() As String = Buffer.Split(New Char() {"="c}, 2)
+                                Values(0) = Values(0).Trim()
+                                ' Do we already have a column with this key
+                                If DT.Columns(Values(0)) Is Nothing Then ' No, add this column
+                                    DT.Columns.Add(Values(0))
 
-                                If Values.Length = 2 Then
-                                    Row(Values(0)) = Values(1)
-                                Else
-                                    Row(Values(0)) = ""
+                                    If Values.Length = 2 Then
+                                        Row(Values(0)) = Values(1).Trim()
+                                    Else
+                                        Row(Values(0)) = ""
+                                    End If
+
+                                    ' Will need to add row
+                                    InRow = True
                                 End If
-
-                                ' Will need to add row
-                                InRow = True
                             End If
                         End If
                     End If
+
+                    ' Read next line in file
+                    Buffer = sr.ReadLine()
+                End While
+
+                ' Save last row, if any
+                If InRow Then
+                    DT.Rows.Add(Row)
                 End If
-
-                ' Read next line in file
-                Buffer = sr.ReadLine()
-            End While
-
-            ' Save last row, if any
-            If InRow Then
-                DT.Rows.Add(Row)
-            End If
-
-            ' Close file
-            sr.Close()
+            Finally
+                ' Close file, also after an error
+                sr.Close()
+            End Try
         End If
     End Sub
     Private Sub Save()
@@ -215,18 +218,22 @@ Public Class f_INI
             File.Delete(mFileName)
         End If
         Dim sw As StreamWriter = File.CreateText(mFileName)
-        ' Iterate through all DataTables
-        For Each DT In mData.Tables
-            sw.WriteLine("[" & DT.TableName & "]")
-            ' Iterate through each column and write name and value
-            For Each Col In DT.Columns
-                Dim Value As String = DT.Rows(0)(Col).ToString
-                sw.WriteLine(Col.ColumnName & "=" & Value)
+        Try
+            ' Iterate through all DataTables
+            For Each DT In mData.Tables
+                sw.WriteLine("[" & DT.TableName & "]")
+                ' Iterate through each column and write name and value
+                For Each Col In DT.Columns
+                    Dim Value As String = DT.Rows(0)(Col).ToString
+                    sw.WriteLine(Col.ColumnName & "=" & Value)
+                Next
+                ' A blank line separates sections.
+                sw.WriteLine("")
             Next
-            ' A blank line separates sections.
-            sw.WriteLine("")
-        Next
-        sw.Close()
+        Finally
+            ' The writer is closed also after an error
+            sw.Close()
+        End Try
     End Sub
     Private Sub aboutFunctions(ByVal libraryName As String, ByVal start As Integer)
         Dim vers As String = libraryName & Chr(10)

@@ -14,6 +14,8 @@ Public Class f_INITests
 
     <Fact>
     Public Sub WriteIsReadBackAfterTheFileIsOpenedAnew()
+        ' A section without keys takes a write too.
+        File.WriteAllText(FileINI, "[Skin]" & vbCrLf)
         Dim ini As New renmenia.functions.f_INI(FileINI)
         ini.write1("Weather", "ID", "5483")
         ini.write1("Skin", "Name", "Default")
@@ -64,16 +66,16 @@ Public Class f_INITests
     <Fact>
     Public Sub ReadingRules()
         File.WriteAllText(FileINI, String.Join(vbCrLf, New String() {
-            "; comment", "", "[Weather]", "  ; indented comment  ", "ID=1", "ID=2", "  Country=ru  ", "Label=a=b", "",
+            "Global=1", "; comment", "", "[Weather]", "  ; indented comment  ", "ID=1", "ID=2", "  Country = ru  ", "Label=a=b", "",
             "[Skin]", "Name=a", "[Weather]", "ID=3", "Extra=x"}))
         Dim ini As New renmenia.functions.f_INI(FileINI)
-        ' Comments and blank lines are skipped, and the line is trimmed before it is read.
+        ' Keys before the first section, comments and blank lines are skipped; line, key and value are trimmed.
         Assert.Equal(New Object() {"Weather", "Skin"}, ini.SectionNames().ToArray())
         Assert.Equal("ru", ini.read1("Weather", "Country", "0"))
         ' A key met twice keeps its first value.
         Assert.Equal("1", ini.read1("Weather", "ID", "0"))
-        ' A value holding "=" is stored as "".
-        Assert.Equal("", ini.read1("Weather", "Label", "0"))
+        ' Only the first "=" splits the line.
+        Assert.Equal("a=b", ini.read1("Weather", "Label", "0"))
         ' The keys under a section met twice are skipped.
         Assert.Equal("0", ini.read1("Weather", "Extra", "0"))
     End Sub
