@@ -187,9 +187,6 @@ Public Class f_INI
                                     Else
                                         Row(Values(0)) = ""
                                     End If
-
-                                    ' Will need to add row
-                                    InRow = True
                                 End If
                             End If
                         End If
