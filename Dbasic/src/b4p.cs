@@ -291,9 +291,9 @@ namespace Dbasic
 				// Loop counter for rows 0..3 of var__main_weather, one row per forecast period. It
 				// is kept as a culture-invariant string, the way the runtime stores locals.
 				localVars0 = "0";
-				double b4pForEnd0 = 3;
-				double i469 = double.Parse(localVars0, b4p.cul);
-				while (i469 <= b4pForEnd0) 
+				double lastPeriod = 3;
+				double period = double.Parse(localVars0, b4p.cul);
+				while (period <= lastPeriod) 
 				{
 					// Column layout of each row: 2 datetime, 3 HHii, 4 cloud_cover, 5
 					// precipitation, 6 pressure, 7 temperature, 8 humidity, 9 wind_direction, 10
@@ -338,7 +338,7 @@ namespace Dbasic
 					// matters, because each one starts from the buffer's beginning.
 					this.var__main_temp = this.Other.SubString(this.var__main_temp, (int)(double)(this.var__main_temp.IndexOf("</timestep>", (int)5)), (int)((double)this.var__main_temp.Length - (double)this.var__main_temp.IndexOf("</timestep>", (int)5) + 1));
 					{
-						double an = i469 = i469 + 1; localVars0 = an.ToString(b4p.cul);
+						double an = period = period + 1; localVars0 = an.ToString(b4p.cul);
 					}
 				}
 				string ret;
@@ -514,17 +514,17 @@ namespace Dbasic
 			string localVars44 = "";
 			string localVars46 = "";
 			string localVars47 = "";
-			double i470, i471;
-			string select471;
-			string select473;
+			double lastPeriod, period;
+			string englishDayName;
+			string fallsCode;
 			try 
 			{
 				localVars26 = "0";
-				i470 = 3;
-				i471 = double.Parse(localVars26, b4p.cul);
-				double counter_75;
-				DateTime dt_77;
-				while (i471 <= i470) 
+				lastPeriod = 3;
+				period = double.Parse(localVars26, b4p.cul);
+				double dateTicks;
+				DateTime periodDate;
+				while (period <= lastPeriod) 
 				{
 					// The first two characters of the HHii value are read as the hour. Hours below
 					// 10 choose the night icon suffix "n", otherwise "d". Example: "06" gives n
@@ -646,48 +646,48 @@ namespace Dbasic
 					// the part of the datetime before the first space is parsed. dateFormat is a
 					// shared field, and it is reassigned before each use in this loop.
 					this.dateFormat = "yyyy-m-dd".ToLower(b4p.cul).Replace("m","M");
-					counter_75 = this.Other.DateTimeParse(this.Other.SubString((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47, 0, (int)(double)((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47).IndexOf(" ", (int)0)), this.dateFormat);
+					dateTicks = this.Other.DateTimeParse(this.Other.SubString((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47, 0, (int)(double)((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47).IndexOf(" ", (int)0)), this.dateFormat);
 					// The parsed date is kept as a tick count in string form, and is rebuilt into
 					// a DateTime below for each format.
-					localVars46 = counter_75.ToString(b4p.cul);
+					localVars46 = dateTicks.ToString(b4p.cul);
 					this.dateFormat = "dddd".ToLower(b4p.cul).Replace("m","M");
-					dt_77 = new System.DateTime((long)(localVars46 == "" ? 0 : double.Parse(localVars46, b4p.cul)));
+					periodDate = new System.DateTime((long)(localVars46 == "" ? 0 : double.Parse(localVars46, b4p.cul)));
 					// Formatting with the en-US culture makes "dddd" always give English day
 					// names, which the chain below maps to Russian.
-					select471 = dt_77.ToString(dateFormat, b4p.cul);
-					if (select471 == "Monday")
+					englishDayName = periodDate.ToString(dateFormat, b4p.cul);
+					if (englishDayName == "Monday")
 					{
 						localVars30 = "Понедельник";
 					}
-					else if (select471 == "Tuesday")
+					else if (englishDayName == "Tuesday")
 					{
 						localVars30 = "Вторник";
 					}
-					else if (select471 == "Wednesday")
+					else if (englishDayName == "Wednesday")
 					{
 						localVars30 = "Среда";
 					}
-					else if (select471 == "Thursday")
+					else if (englishDayName == "Thursday")
 					{
 						localVars30 = "Четверг";
 					}
-					else if (select471 == "Friday")
+					else if (englishDayName == "Friday")
 					{
 						localVars30 = "Пятница";
 					}
-					else if (select471 == "Saturday")
+					else if (englishDayName == "Saturday")
 					{
 						localVars30 = "Суббота";
 					}
-					else if (select471 == "Sunday")
+					else if (englishDayName == "Sunday")
 					{
 						localVars30 = "Воскресенье";
 					}
 					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "day", localVars30);
 					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "day", localVars30);
 					this.dateFormat = "dd".ToLower(b4p.cul).Replace("m","M");
-					dt_77 = new System.DateTime((long)(localVars46 == "" ? 0 : double.Parse(localVars46, b4p.cul)));
-					localVars44 = dt_77.ToString(dateFormat, b4p.cul);
+					periodDate = new System.DateTime((long)(localVars46 == "" ? 0 : double.Parse(localVars46, b4p.cul)));
+					localVars44 = periodDate.ToString(dateFormat, b4p.cul);
 					// The division and multiplication are done in double arithmetic, so this test
 					// is simply day < 10. In that case the leading zero is dropped. Example: "07"
 					// becomes "7", while "15" is left unchanged.
@@ -707,22 +707,22 @@ namespace Dbasic
 					localVars28 = localVars47 == null ? "" : localVars47;
 					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "datetime", localVars31 + localVars28);
 					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "datetime", localVars31 + localVars28);
-					select473 = (localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)11]) == null ? "" : localVars47;
+					fallsCode = (localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)11]) == null ? "" : localVars47;
 					// This uses plain equality, unlike the icon choice above, so an empty falls
 					// value matches no case.
-					if (select473 == "0")
+					if (fallsCode == "0")
 					{
 						localVars1 = "Без осадков";
 					}
-					else if (select473 == "1")
+					else if (fallsCode == "1")
 					{
 						localVars1 = "Дождь";
 					}
-					else if (select473 == "2")
+					else if (fallsCode == "2")
 					{
 						localVars1 = "Дождь со снегом";
 					}
-					else if (select473 == "3")
+					else if (fallsCode == "3")
 					{
 						localVars1 = "Снег";
 					}
@@ -761,7 +761,7 @@ namespace Dbasic
 					// The wind speed is written as the raw value with " м/с" appended.
 					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "swind", ((string)((localVars40 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)10]) == null ? "" : localVars40)) + " м/с");
 					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "swind", ((string)((localVars39 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)10]) == null ? "" : localVars39)) + " м/с");
-					i471 = (i471 = i471 + 1); localVars26 = i471.ToString(b4p.cul);
+					period = (period = period + 1); localVars26 = period.ToString(b4p.cul);
 				}
 				// The placeholders in the configured label are all filled from row 0, the first
 				// period. Replace is case-sensitive, so "%HH" and "%h" are separate codes. "%rt"
