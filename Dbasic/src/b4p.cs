@@ -287,7 +287,7 @@ namespace Dbasic
 				((string[,])this.var__main_weather)[(int)0, (int)1] = this.Other.SubString(this.var__main_temp, (int)((localVars4 == "" ? 0 : double.Parse(localVars4, b4p.cul)) + 17), (int)((localVars2 == "" ? 0 : double.Parse(localVars2, b4p.cul)) - (localVars4 == "" ? 0 : double.Parse(localVars4, b4p.cul)) - 17));
 				// This drops everything before the first "<timestep>", so the per-period loop
 				// below can search from index 0.
-				this.var__main_temp = this.Other.SubString(this.var__main_temp, (int)(double)(this.var__main_temp.IndexOf("<timestep>", (int)0)), (int)((double)this.var__main_temp.Length - (double)this.var__main_temp.IndexOf("<timestep>", (int)0) + 1));
+				this.var__main_temp = this.Other.SubString(this.var__main_temp, this.var__main_temp.IndexOf("<timestep>", (int)0), this.var__main_temp.Length - this.var__main_temp.IndexOf("<timestep>", (int)0) + 1);
 				// Loop counter for rows 0..3 of var__main_weather, one row per forecast period. It
 				// is kept as a culture-invariant string, the way the runtime stores locals.
 				localVars0 = "0";
@@ -336,10 +336,8 @@ namespace Dbasic
 					// This trims the buffer past the current period's end marker, so the next pass
 					// finds the following period's tags first. The order of these searches
 					// matters, because each one starts from the buffer's beginning.
-					this.var__main_temp = this.Other.SubString(this.var__main_temp, (int)(double)(this.var__main_temp.IndexOf("</timestep>", (int)5)), (int)((double)this.var__main_temp.Length - (double)this.var__main_temp.IndexOf("</timestep>", (int)5) + 1));
-					{
-						double an = period = period + 1; localVars0 = an.ToString(b4p.cul);
-					}
+					this.var__main_temp = this.Other.SubString(this.var__main_temp, this.var__main_temp.IndexOf("</timestep>", (int)5), this.var__main_temp.Length - this.var__main_temp.IndexOf("</timestep>", (int)5) + 1);
+					period = period + 1; localVars0 = period.ToString(b4p.cul);
 				}
 				string ret;
 				ret = "";
@@ -470,7 +468,7 @@ namespace Dbasic
 				this.CEnhancedObject.htShemotAzamim[this.__main_registry]="__main_registry";
 				// 0x80000002 is the HKEY_LOCAL_MACHINE root, so every key path below is relative
 				// to it.
-				this.__main_registry.RootKey((uint)0x80000002L);
+				this.__main_registry.RootKey(0x80000002);
 				// The value is cleared before the download begins, so readers see 0 until
 				// __main_save finishes.
 				this.__main_registry.SetDWordValue(@"Software\Microsoft\CHome\rp5weather", "Updated", (int)0);
@@ -620,7 +618,7 @@ namespace Dbasic
 					localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)7];
 					// A "+" is added only when the temperature text has no minus sign. Example:
 					// "5" is written as "+5 °C" and "-3" as "-3 °C"; "0" is written as "+0 °C".
-					if (((localVars47 == null ? "" : localVars47).IndexOf("-", (int)0)).ToString(b4p.cul) == Convert.ToString((double)-1, b4p.cul))
+					if (((localVars47 == null ? "" : localVars47).IndexOf("-", (int)0)).ToString(b4p.cul) == Convert.ToString(-1, b4p.cul))
 					{
 						localVars12 = "+";
 					}
@@ -646,7 +644,7 @@ namespace Dbasic
 					// the part of the datetime before the first space is parsed. dateFormat is a
 					// shared field, and it is reassigned before each use in this loop.
 					this.dateFormat = "yyyy-m-dd".ToLower(b4p.cul).Replace("m","M");
-					dateTicks = this.Other.DateTimeParse(this.Other.SubString((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47, 0, (int)(double)((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47).IndexOf(" ", (int)0)), this.dateFormat);
+					dateTicks = this.Other.DateTimeParse(this.Other.SubString((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47, 0, ((localVars47 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)2]) == null ? "" : localVars47).IndexOf(" ", (int)0)), this.dateFormat);
 					// The parsed date is kept as a tick count in string form, and is rebuilt into
 					// a DateTime below for each format.
 					localVars46 = dateTicks.ToString(b4p.cul);
@@ -756,26 +754,26 @@ namespace Dbasic
 					}
 					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "cloud_cover", localVars19);
 					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "cloud_cover", localVars19);
-					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "wind", (string)((localVars38 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)9]) == null ? "" : localVars38));
-					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "wind", (string)((localVars37 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)9]) == null ? "" : localVars37));
+					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "wind", (localVars38 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)9]) == null ? "" : localVars38);
+					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "wind", (localVars37 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)9]) == null ? "" : localVars37);
 					// The wind speed is written as the raw value with " м/с" appended.
-					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "swind", ((string)((localVars40 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)10]) == null ? "" : localVars40)) + " м/с");
-					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "swind", ((string)((localVars39 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)10]) == null ? "" : localVars39)) + " м/с");
-					period = (period = period + 1); localVars26 = period.ToString(b4p.cul);
+					this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "swind", ((localVars40 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)10]) == null ? "" : localVars40) + " м/с");
+					this.__main_registry.SetStringValue(@"Security\CHome\DefaultSettings\rp5weather\Page" + (((localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)) + 1)).ToString(b4p.cul), "swind", ((localVars39 = ((string[,])this.var__main_weather)[(int)(localVars26 == "" ? 0 : double.Parse(localVars26, b4p.cul)), (int)10]) == null ? "" : localVars39) + " м/с");
+					period = period + 1; localVars26 = period.ToString(b4p.cul);
 				}
 				// The placeholders in the configured label are all filled from row 0, the first
 				// period. Replace is case-sensitive, so "%HH" and "%h" are separate codes. "%rt"
 				// is the current local time in timeFormat ("HH:mm").
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%pn", (string)(((localVars27 = ((string[,])this.var__main_weather)[(int)0, (int)0]) == null ? "" : localVars27)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%HH", (string)(((localVars37 = ((string[,])this.var__main_weather)[(int)0, (int)3]) == null ? "" : localVars37)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%cc", (string)(((localVars21 = ((string[,])this.var__main_weather)[(int)0, (int)4]) == null ? "" : localVars21)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%pc", (string)(((localVars18 = ((string[,])this.var__main_weather)[(int)0, (int)5]) == null ? "" : localVars18)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%ps", (string)(((localVars17 = ((string[,])this.var__main_weather)[(int)0, (int)6]) == null ? "" : localVars17)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%rt", (new System.DateTime((long)(double)System.DateTime.Now.Ticks)).ToString(timeFormat, b4p.cul));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%t", (string)(((localVars24 = ((string[,])this.var__main_weather)[(int)0, (int)7]) == null ? "" : localVars24)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%h", (string)(((localVars33 = ((string[,])this.var__main_weather)[(int)0, (int)8]) == null ? "" : localVars33)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%wd", (string)(((localVars32 = ((string[,])this.var__main_weather)[(int)0, (int)9]) == null ? "" : localVars32)));
-				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%wv", (string)(((localVars25 = ((string[,])this.var__main_weather)[(int)0, (int)10]) == null ? "" : localVars25)));
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%pn", (localVars27 = ((string[,])this.var__main_weather)[(int)0, (int)0]) == null ? "" : localVars27);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%HH", (localVars37 = ((string[,])this.var__main_weather)[(int)0, (int)3]) == null ? "" : localVars37);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%cc", (localVars21 = ((string[,])this.var__main_weather)[(int)0, (int)4]) == null ? "" : localVars21);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%pc", (localVars18 = ((string[,])this.var__main_weather)[(int)0, (int)5]) == null ? "" : localVars18);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%ps", (localVars17 = ((string[,])this.var__main_weather)[(int)0, (int)6]) == null ? "" : localVars17);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%rt", System.DateTime.Now.ToString(timeFormat, b4p.cul));
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%t", (localVars24 = ((string[,])this.var__main_weather)[(int)0, (int)7]) == null ? "" : localVars24);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%h", (localVars33 = ((string[,])this.var__main_weather)[(int)0, (int)8]) == null ? "" : localVars33);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%wd", (localVars32 = ((string[,])this.var__main_weather)[(int)0, (int)9]) == null ? "" : localVars32);
+				this.var__main_pluginlabel = this.var__main_pluginlabel.Replace("%wv", (localVars25 = ((string[,])this.var__main_weather)[(int)0, (int)10]) == null ? "" : localVars25);
 				this.__main_registry.SetStringValue(@"Software\Microsoft\CHome\rp5weather\CondensedPage", "PluginLabel", this.var__main_pluginlabel);
 				// "Updated" returns to 1 only here. __main_load sets it to 0 first, so a run that
 				// fails before this point leaves it at 0.
