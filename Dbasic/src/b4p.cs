@@ -339,9 +339,7 @@ namespace Dbasic
 					this.var__main_temp = this.Other.SubString(this.var__main_temp, this.var__main_temp.IndexOf("</timestep>", (int)5), this.var__main_temp.Length - this.var__main_temp.IndexOf("</timestep>", (int)5) + 1);
 					period = period + 1; localVars0 = period.ToString(b4p.cul);
 				}
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 			catch (System.Exception _ex) 
 			{
@@ -371,16 +369,12 @@ namespace Dbasic
 				this.__main_update();
 				this.__main_parse();
 				this.__main_save();
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 			catch (System.Exception _ex) 
 			{
 				this.ShowError(_ex,"__main_app_start");
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 		}
 		private string __main_update() 
@@ -438,9 +432,7 @@ namespace Dbasic
 				this.var__main_temp = this.__main_response.GetString();
 				this.__main_response.Close();
 				Cursor.Current = (bool.Parse("false".ToLower(cul))) ? System.Windows.Forms.Cursors.WaitCursor : System.Windows.Forms.Cursors.Default;
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 			catch (System.Exception _ex) 
 			{
@@ -472,16 +464,12 @@ namespace Dbasic
 				// The value is cleared before the download begins, so readers see 0 until
 				// __main_save finishes.
 				this.__main_registry.SetDWordValue(@"Software\Microsoft\CHome\rp5weather", "Updated", (int)0);
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 			catch (System.Exception _ex) 
 			{
 				this.ShowError(_ex,"__main_load");
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 		}
 		private string __main_save() 
@@ -778,16 +766,12 @@ namespace Dbasic
 				// "Updated" returns to 1 only here. __main_load sets it to 0 first, so a run that
 				// fails before this point leaves it at 0.
 				this.__main_registry.SetDWordValue(@"Software\Microsoft\CHome\rp5weather", "Updated", (int)1);
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 			catch (System.Exception _ex) 
 			{
 				this.ShowError(_ex,"__main_save");
-				string ret;
-				ret = "";
-				return ret;
+				return "";
 			} 
 		}
 		private void initialize() 
